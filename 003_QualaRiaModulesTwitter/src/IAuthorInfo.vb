@@ -1,0 +1,4 @@
+Public Interface IAuthorInfo
+    Property Name() As String
+    Property Uri() As String
+End Interface
