@@ -1,0 +1,6 @@
+<%@ Page Language="C#" Inherits="DotNetNuke.Framework.DefaultPage" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title>Site</title></head>
+<body><form id="Form" runat="server"></form></body>
+</html>

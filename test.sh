@@ -1,0 +1,6 @@
+#!/bin/bash
+# Starts the site (start.sh), then builds and runs every test of the solution against it.
+set -e
+cd "$(dirname "$0")"
+bash start.sh
+MONO_IOMAP=all dotnet test QualaRia.slnx
