@@ -29,8 +29,9 @@ cp stubs/host/*.aspx stubs/host/web.config 005_part/src/Test.aspx "$SITE/"
 sed -i "s/:8080\//:$PORT\//" "$SITE/web.config"
 layout() { # layout SRC MODULE: the markup and resources of a module
   mkdir -p "$SITE/DesktopModules/WnsModules/$2"
-  (cd "$1" && find . -name '*.as?x' -o -name '*.aspx' -o -name '*.resx' | cpio -pdm --quiet "$SITE/DesktopModules/WnsModules/$2")
+  (cd "$1" && find . -name '*.as?x' -o -name '*.aspx' -o -name '*.resx' | xargs cp --parents -t "$SITE/DesktopModules/WnsModules/$2")
 }
+layout 004_QualaRiaModulesFeedHandler/src FeedHandler
 
 # Serve: fastcgi-mono-server4 runs the site, nginx on 127.0.0.1:$PORT passes it every request.
 [ -f "$RUN/fastcgi.pid" ] && kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null || true
@@ -68,4 +69,7 @@ for i in $(seq 1 120); do
   sleep 1
 done
 curl -sf -o /dev/null "$URL/Test.aspx" || { echo "the site did not start: see $RUN/"; exit 1; }
-echo "Site: $URL/Test.aspx"
+echo "Site: $URL/Test.aspx
+Host page: $URL/Default.aspx?tabid=1
+FeedHandler: $URL/DesktopModules/WnsModules/FeedHandler/Feed.ashx?fid=F&mid=M
+  $URL/Default.aspx?tabid=1&mid=2&ctl=EditRule&FeedId=F[&RuleId=R]"

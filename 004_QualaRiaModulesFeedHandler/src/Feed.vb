@@ -43,7 +43,7 @@ Public Class Feed : Implements IHttpHandler, IRequiresSessionState
             End If
             Dim req = Context.Request.Params("mid")
             If Not req Is Nothing Then
-                p_ModuleId = Integer.Parse(req.ToString, Globalization.NumberStyles.Integer)
+                p_ModuleId = Integer.Parse(req.ToString, System.Globalization.NumberStyles.Integer)
             End If
             Return p_ModuleId
         End Get
@@ -56,7 +56,7 @@ Public Class Feed : Implements IHttpHandler, IRequiresSessionState
             End If
             Dim req = Context.Request.Params("fid")
             If Not req Is Nothing Then
-                p_FeedId = Integer.Parse(req.ToString, Globalization.NumberStyles.Integer)
+                p_FeedId = Integer.Parse(req.ToString, System.Globalization.NumberStyles.Integer)
             End If
             Return p_FeedId
         End Get
@@ -72,7 +72,7 @@ Public Class Feed : Implements IHttpHandler, IRequiresSessionState
             End If
             Dim req = Context.Request.Params("ic")
             If Not req Is Nothing Then
-                p_ItemCount = Integer.Parse(req.ToString, Globalization.NumberStyles.Integer)
+                p_ItemCount = Integer.Parse(req.ToString, System.Globalization.NumberStyles.Integer)
             End If
             If p_ItemCount <= 0 Then
                 p_ItemCount = 10
@@ -121,9 +121,7 @@ Public Class Feed : Implements IHttpHandler, IRequiresSessionState
         ' regular output
         If Not (ModuleId > 0 Or FeedId > 0) Then
             XmlFeed = ErrorOutput("There were missing parameters in your request.")
-        End If
-
-        If Feed Is Nothing Then
+        ElseIf Feed Is Nothing Then
             XmlFeed = ErrorOutput("Your xml feed id is invalid.")
         End If
 

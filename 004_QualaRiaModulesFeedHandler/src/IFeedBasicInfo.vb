@@ -1,0 +1,3 @@
+Public Interface IFeedBasicInfo
+    Property FeedUrl() As String
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IFeedIdInfo
+    Property FeedId() As Integer
+End Interface

@@ -1,0 +1,4 @@
+Public Interface IModuleIdInfo
+    Inherits IPortalIdInfo, ITabIdInfo
+    Property ModuleId() As Integer
+End Interface

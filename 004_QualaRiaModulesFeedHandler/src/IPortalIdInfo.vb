@@ -1,0 +1,3 @@
+Public Interface IPortalIdInfo
+    Property PortalId() As Integer
+End Interface

@@ -1,0 +1,3 @@
+Public Interface ITabIdInfo
+    Property TabId() As Integer
+End Interface
