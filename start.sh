@@ -32,6 +32,9 @@ layout() { # layout SRC MODULE: the markup and resources of a module
   (cd "$1" && find . -name '*.as?x' -o -name '*.aspx' -o -name '*.resx' | xargs cp --parents -t "$SITE/DesktopModules/WnsModules/$2")
 }
 layout 004_QualaRiaModulesFeedHandler/src FeedHandler
+layout 003_QualaRiaModulesTwitter/src Twitter
+mkdir -p "$SITE/App_Data" && cp stubs/TwitterSearch/tweets.xml "$SITE/App_Data/"
+cp stubs/TwitterSearch/TwitterSearch.ashx "$SITE/"
 
 # Serve: fastcgi-mono-server4 runs the site, nginx on 127.0.0.1:$PORT passes it every request.
 [ -f "$RUN/fastcgi.pid" ] && kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null || true
@@ -72,4 +75,8 @@ curl -sf -o /dev/null "$URL/Test.aspx" || { echo "the site did not start: see $R
 echo "Site: $URL/Test.aspx
 Host page: $URL/Default.aspx?tabid=1
 FeedHandler: $URL/DesktopModules/WnsModules/FeedHandler/Feed.ashx?fid=F&mid=M
-  $URL/Default.aspx?tabid=1&mid=2&ctl=EditRule&FeedId=F[&RuleId=R]"
+  $URL/Default.aspx?tabid=1&mid=2&ctl=EditRule&FeedId=F[&RuleId=R]
+Twitter: $URL/Default.aspx?tabid=1&mid=1&ctl=Edit
+  $URL/DesktopModules/WnsModules/Twitter/search.ashx?st=...&as=...
+  $URL/DesktopModules/WnsModules/Twitter/settings.ashx?tmid=1&mid=1&jh=false&juihu=&juit=ui-lightness&sg=false&trr=60&tst=...
+  $URL/DesktopModules/WnsModules/Twitter/SearchHistory.ashx?st=...&ac=save|get&mid=1&uid=1"

@@ -59,12 +59,12 @@ Public Class SearchHistoryHandler
             Throw New ArgumentNullException("ac")
         End If
         If context.Request.QueryString("mid") IsNot Nothing Then
-            p_Moduleid = Int32.Parse(context.Request.QueryString("mid").ToString, Globalization.NumberStyles.Integer)
+            p_Moduleid = Int32.Parse(context.Request.QueryString("mid").ToString, System.Globalization.NumberStyles.Integer)
         Else
             Throw New ArgumentNullException("mid")
         End If
         If context.Request.QueryString("uid") IsNot Nothing Then
-            p_UserId = Int32.Parse(context.Request.QueryString("uid").ToString, Globalization.NumberStyles.Integer)
+            p_UserId = Int32.Parse(context.Request.QueryString("uid").ToString, System.Globalization.NumberStyles.Integer)
         Else
             Throw New ArgumentNullException("uid")
         End If

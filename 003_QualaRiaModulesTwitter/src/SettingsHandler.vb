@@ -93,12 +93,12 @@ Public Class SettingsHandler : Implements Web.IHttpHandler, System.Web.SessionSt
             context.Response.ContentType = "text/plain"
 
             If Not context.Request.QueryString("tmid") Is Nothing Then
-                p_TabModuleId = Int32.Parse(context.Request.QueryString("tmid").ToString, Globalization.NumberStyles.Integer)
+                p_TabModuleId = Int32.Parse(context.Request.QueryString("tmid").ToString, System.Globalization.NumberStyles.Integer)
             Else
                 Throw New ArgumentNullException("tmid parameter missing")
             End If
             If Not context.Request.QueryString("mid") Is Nothing Then
-                p_ModuleId = Int32.Parse(context.Request.QueryString("mid").ToString, Globalization.NumberStyles.Integer)
+                p_ModuleId = Int32.Parse(context.Request.QueryString("mid").ToString, System.Globalization.NumberStyles.Integer)
             Else
                 Throw New ArgumentNullException("mid parameter missing")
             End If
@@ -141,7 +141,7 @@ Public Class SettingsHandler : Implements Web.IHttpHandler, System.Web.SessionSt
                 Throw New ArgumentNullException("sg parameter missing")
             End If
             If Not context.Request.QueryString("trr") Is Nothing Then
-                p_TwitterRefreshRate = Int32.Parse(context.Request.QueryString("trr").ToString, Globalization.NumberStyles.Integer)
+                p_TwitterRefreshRate = Int32.Parse(context.Request.QueryString("trr").ToString, System.Globalization.NumberStyles.Integer)
             Else
                 Throw New ArgumentNullException("trr parameter missing")
             End If

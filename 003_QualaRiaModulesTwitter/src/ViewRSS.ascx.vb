@@ -16,7 +16,7 @@ Imports DotNetNuke.Security
 Imports DotNetNuke.Security.Permissions
 
 Public MustInherit Class ViewTwitterView
-    Inherits ZENDETROPortalModuleBase
+    Inherits WNSPortalModuleBase
     Implements IActionable
 
 #Region " Constants "
@@ -160,6 +160,8 @@ Public MustInherit Class ViewTwitterView
         End If
         If String.IsNullOrEmpty(Me.TwitterSearchTerms) Then
             UI.Skins.Skin.AddModuleMessage(Me, GetLocalizedString("MissingModuleSettings.Text"), Skins.Controls.ModuleMessage.ModuleMessageType.RedError)
+        Else
+            BuildSearchResults()
         End If
     End Sub
 

@@ -1,4 +1,4 @@
-<%@ Control Language="C#" Inherits="QualaRia.Modules.FeedHandler.EditRule" %>
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="QualaRia.Modules.FeedHandler.EditRule" %>
 <%@ Register TagPrefix="dnn" Namespace="DotNetNuke.UI.UserControls" Assembly="DotNetNuke" %>
 <asp:ValidationSummary ID="vsError" runat="server" />
 <div>

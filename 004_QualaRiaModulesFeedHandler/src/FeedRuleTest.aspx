@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="QualaRia.Modules.FeedHandler.FeedRuleTest" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="QualaRia.Modules.FeedHandler.FeedRuleTest" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>Feed rule test</title></head>

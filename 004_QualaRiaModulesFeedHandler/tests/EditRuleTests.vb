@@ -6,35 +6,35 @@ Public Class EditRuleTests
 
     <Fact>
     Public Sub EditorSavesUpdatesAndDeletesARule()
-        Dim feedId As Integer = AddFeed(-1, Url & "/RSS.aspx?TabId=1&ModuleId=1")
+        Dim feedId As Integer = FeedTests.AddFeed(-1, Url & "/RSS.aspx?TabId=1&ModuleId=1")
         Dim saved As HttpResponseMessage = PostBack(Editor(feedId), "dnn_ctr2$lnkSubmit", "dnn_ctr2$txtRuleName", "Rename", "dnn_ctr2$txtLookFor", "old", "dnn_ctr2$txtReplaceWith", "new")
         Assert.Equal(Net.HttpStatusCode.Found, saved.StatusCode)
         Assert.EndsWith("/Default.aspx?tabid=1&mid=2&ctl=EditRules&FeedId=" & feedId, saved.Headers.Location.OriginalString)
-        Dim rule As FeedRuleInfo = Assert.Single(GetFeedRules(feedId))
+        Dim rule As FeedRuleInfo = Assert.Single(FeedTests.GetFeedRules(feedId))
         Assert.Equal({"Rename", "old", "new"}, {rule.RuleName, rule.LookFor, rule.ReplaceWith})
 
         Dim page As String = GetPage(Editor(feedId, rule.RuleId.ToString()))
         Assert.Contains("value=""old"" name=""dnn_ctr2$txtLookFor""", page)
         PostBack(Editor(feedId, rule.RuleId.ToString()), "dnn_ctr2$lnkSubmit", "dnn_ctr2$txtReplaceWith", "newer")
-        Assert.Equal("newer", Assert.Single(GetFeedRules(feedId)).ReplaceWith)
+        Assert.Equal("newer", Assert.Single(FeedTests.GetFeedRules(feedId)).ReplaceWith)
 
         Assert.Contains("return confirm(", page)
         Assert.Equal(Net.HttpStatusCode.Found, PostBack(Editor(feedId, rule.RuleId.ToString()), "dnn_ctr2$lnkDelete").StatusCode)
-        Assert.Empty(GetFeedRules(feedId))
+        Assert.Empty(FeedTests.GetFeedRules(feedId))
     End Sub
 
     <Fact>
     Public Sub EditorShowsNotFoundAndValidatorMessages()
-        Dim feedId As Integer = AddFeed(-1, "")
+        Dim feedId As Integer = FeedTests.AddFeed(-1, "")
         Assert.Contains("The rule was not found.", GetPage(Editor(feedId, "999999")))
         Dim page As String = PostBack(Editor(feedId), "dnn_ctr2$lnkSubmit", "dnn_ctr2$txtRuleName", "Rename", "dnn_ctr2$txtLookFor", "").Content.ReadAsStringAsync().Result
         Assert.Contains("Look for is required.", page)
-        Assert.Empty(GetFeedRules(feedId))
+        Assert.Empty(FeedTests.GetFeedRules(feedId))
     End Sub
 
     <Fact>
     Public Sub TestLinkOpensTheRuleTestOrAlerts()
-        Dim feedId As Integer = AddFeed(1, "")
+        Dim feedId As Integer = FeedTests.AddFeed(1, "")
         Dim page As String = PostBack(Editor(feedId), "dnn_ctr2$lnkTestRule", "dnn_ctr2$txtLookFor", "Twitter", "dnn_ctr2$txtReplaceWith", "Tweets").Content.ReadAsStringAsync().Result
         Dim rss As String = Web.HttpUtility.UrlEncode(Url & "/RSS.aspx?TabId=1&ModuleId=1")
         Dim testUrl As String = "/DesktopModules/WnsModules/FeedHandler/FeedRuleTest.aspx?FeedUrl=" & rss & "&LookFor=Twitter&ReplaceWith=Tweets"

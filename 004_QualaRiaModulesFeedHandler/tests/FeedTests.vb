@@ -2,6 +2,16 @@ Imports Microsoft.ApplicationBlocks.Data
 
 Public Class FeedTests
 
+    Friend Shared Function AddFeed(ByVal FeedModuleId As Integer, ByVal FeedImportUrl As String) As Integer
+        Return CInt(SqlHelper.ExecuteScalar(Db, "wns_xfh_AddFeed", 2, "Test feed", FeedModuleId, FeedImportUrl, "Feed.ashx"))
+    End Function
+
+    Friend Shared Function GetFeedRules(ByVal FeedId As Integer) As FeedRuleInfoCollection
+        Dim rules As New FeedRuleInfoCollection
+        rules.Fill(SqlHelper.ExecuteReader(Db, "wns_xfh_GetFeedRules", FeedId))
+        Return rules
+    End Function
+
     Private Shared Function Feed(ByVal query As String) As String
         Return GetPage("/DesktopModules/WnsModules/FeedHandler/Feed.ashx?" & query)
     End Function

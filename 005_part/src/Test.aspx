@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="Test" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="Test" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>Test</title></head>

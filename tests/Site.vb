@@ -1,8 +1,10 @@
 Imports System.Text.RegularExpressions
 Imports System.Web
-Imports Microsoft.ApplicationBlocks.Data
 
-''' <summary>The started site (README's start command) and its database; SITE_URL and SITE_DB point elsewhere.</summary>
+''' <summary>
+''' The started site (README's start command) and its database, for the modules' tests; SITE_URL
+''' and SITE_DB point elsewhere.
+''' </summary>
 Friend Module Site
     Public ReadOnly Url As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://localhost:8080")
     Public ReadOnly Db As String = If(Environment.GetEnvironmentVariable("SITE_DB"), "Server=localhost;Database=qualaria;User ID=qualaria;Password=qualaria")
@@ -25,13 +27,4 @@ Friend Module Site
         Return Client.PostAsync(Url & path, New FormUrlEncodedContent(form)).Result
     End Function
 
-    Public Function AddFeed(ByVal FeedModuleId As Integer, ByVal FeedImportUrl As String) As Integer
-        Return CInt(SqlHelper.ExecuteScalar(Db, "wns_xfh_AddFeed", 2, "Test feed", FeedModuleId, FeedImportUrl, "Feed.ashx"))
-    End Function
-
-    Public Function GetFeedRules(ByVal FeedId As Integer) As FeedRuleInfoCollection
-        Dim rules As New FeedRuleInfoCollection
-        rules.Fill(SqlHelper.ExecuteReader(Db, "wns_xfh_GetFeedRules", FeedId))
-        Return rules
-    End Function
 End Module
