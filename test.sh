@@ -3,4 +3,5 @@
 set -e
 cd "$(dirname "$0")"
 bash start.sh
+export SITE_URL=${SITE_URL:-http://localhost:${PORT:-8080}}
 MONO_IOMAP=all dotnet test QualaRia.slnx

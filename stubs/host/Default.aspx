@@ -1,4 +1,5 @@
 <%@ Page Language="C#" Inherits="DotNetNuke.Framework.DefaultPage" %>
+<%-- Stand-in for the DotNetNuke host page (stubs/DotNetNuke/Host.vb: DefaultPage). --%>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>Site</title></head>
