@@ -3,7 +3,7 @@
 # builds, lays out the site in site/ and serves it with fastcgi-mono-server4 behind nginx.
 set -e
 cd "$(dirname "$0")"
-ROOT=$PWD SITE=$PWD/site RUN=$PWD/run
+SITE=$PWD/site RUN=$PWD/run
 PORT=${PORT:-8080} FCGI_PORT=${FCGI_PORT:-9000}
 export MONO_IOMAP=all
 

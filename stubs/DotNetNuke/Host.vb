@@ -1,7 +1,6 @@
 ' Stand-in for the DotNetNuke host program (no registry serves it): its Default.aspx, which places
 ' the modules of a tab, and its RSS.aspx, from the host's tables in MariaDB (stubs/host/host.sql).
 Imports System.Configuration
-Imports System.Web.UI.HtmlControls
 Imports System.Web.UI.WebControls
 Imports System.Xml
 Imports DotNetNuke.Entities.Modules
@@ -44,7 +43,7 @@ Namespace Framework
             Response.ContentType = "text/xml"
             Dim tabId As Integer = Integer.Parse(Request.Params("TabId"))
             Dim site As String = Request.Url.GetLeftPart(UriPartial.Authority)
-            Using xml As XmlWriter = XmlWriter.Create(Response.Output, New XmlWriterSettings With {.OmitXmlDeclaration = False})
+            Using xml As XmlWriter = XmlWriter.Create(Response.Output)
                 xml.WriteStartElement("rss")
                 xml.WriteAttributeString("version", "2.0")
                 xml.WriteStartElement("channel")
