@@ -1,6 +1,11 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="QualaRia.Modules.FeedHandler.EditRule" %>
 <%@ Register TagPrefix="dnn" Namespace="DotNetNuke.UI.UserControls" Assembly="DotNetNuke" %>
 <asp:ValidationSummary ID="vsError" runat="server" />
+<script type="text/javascript">
+  function runWnsXfhRuleTest() {
+    document.getElementById('<%= lblTest.ClientID %>').innerHTML = '<%= GetLocalizedString("lblTest.Running") %>';
+  }
+</script>
 <div>
   <dnn:LabelControl ID="lblRuleName" runat="server" Text="Rule name" />
   <asp:TextBox ID="txtRuleName" runat="server" />

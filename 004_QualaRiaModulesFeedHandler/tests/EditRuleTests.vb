@@ -39,6 +39,8 @@ Public Class EditRuleTests
         Dim rss As String = Web.HttpUtility.UrlEncode(Url & "/RSS.aspx?TabId=1&ModuleId=1")
         Dim testUrl As String = "/DesktopModules/WnsModules/FeedHandler/FeedRuleTest.aspx?FeedUrl=" & rss & "&LookFor=Twitter&ReplaceWith=Tweets"
         Assert.Contains("<script type=""text/javascript"">window.open('" & testUrl & "'", page)
+        Assert.Contains("onclick=""runWnsXfhRuleTest();""", page)
+        Assert.Contains("function runWnsXfhRuleTest() {" & vbLf & "    document.getElementById('dnn_ctr2_lblTest').innerHTML = 'Testing the rule...';", page.Replace(vbCrLf, vbLf))
         Dim shown As String = GetPage(testUrl)
         Assert.Matches("(?s)Before.*&lt;title&gt;Twitter&lt;/title&gt;.*After.*&lt;title&gt;Tweets&lt;/title&gt;", shown)
 
