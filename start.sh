@@ -29,7 +29,7 @@ cp stubs/host/*.aspx stubs/host/web.config 005_part/src/Test.aspx "$SITE/"
 sed -i "s/:8080\//:$PORT\//" "$SITE/web.config"
 layout() { # layout SRC MODULE: the markup and resources of a module
   mkdir -p "$SITE/DesktopModules/WnsModules/$2"
-  (cd "$1" && find . -name '*.as?x' -o -name '*.aspx' -o -name '*.resx' | xargs cp --parents -t "$SITE/DesktopModules/WnsModules/$2")
+  (cd "$1" && find . -name '*.as?x' -o -name '*.resx' | xargs cp --parents -t "$SITE/DesktopModules/WnsModules/$2")
 }
 layout 004_QualaRiaModulesFeedHandler/src FeedHandler
 layout 003_QualaRiaModulesTwitter/src Twitter
