@@ -47,9 +47,9 @@ Public MustInherit Class EditTwitterView
                 Return p_SettingsHandlerPath
             Else
                 If Request.IsSecureConnection Then
-                    p_SettingsHandlerPath = "https://" & Request.Url.Host & ControlPath & "settings.ashx"
+                    p_SettingsHandlerPath = "https://" & Request.Url.Authority & ControlPath & "settings.ashx"
                 Else
-                    p_SettingsHandlerPath = "http://" & Request.Url.Host & ControlPath & "settings.ashx"
+                    p_SettingsHandlerPath = "http://" & Request.Url.Authority & ControlPath & "settings.ashx"
                 End If
                 Return p_SettingsHandlerPath
             End If
@@ -67,9 +67,9 @@ Public MustInherit Class EditTwitterView
                 Return p_SearchHistoryHandlerPath
             Else
                 If Request.IsSecureConnection Then
-                    p_SearchHistoryHandlerPath = "https://" & Request.Url.Host & ControlPath & "SearchHistory.ashx"
+                    p_SearchHistoryHandlerPath = "https://" & Request.Url.Authority & ControlPath & "SearchHistory.ashx"
                 Else
-                    p_SearchHistoryHandlerPath = "http://" & Request.Url.Host & ControlPath & "SearchHistory.ashx"
+                    p_SearchHistoryHandlerPath = "http://" & Request.Url.Authority & ControlPath & "SearchHistory.ashx"
                 End If
                 Return p_SearchHistoryHandlerPath
             End If
@@ -203,7 +203,7 @@ Public MustInherit Class EditTwitterView
         If Me.chkModuleSettings.Checked Then
 
             ' Update Module Level 
-            _Settings.UpdateTabModuleSetting(Me.ModuleId, "settings.global", Me.chkModuleSettings.Checked.ToString)
+            _Settings.UpdateModuleSetting(Me.ModuleId, "settings.global", Me.chkModuleSettings.Checked.ToString)
 
             _Settings.UpdateModuleSetting(Me.ModuleId, "twitter.consumer.key", Me.txtTwitterConsumerKey.Text)
 

@@ -68,6 +68,9 @@ Public Class SearchHistoryHandler
         Else
             Throw New ArgumentNullException("uid")
         End If
+        If Me.UserId <> DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo.UserID OrElse Not DotNetNuke.Security.PortalSecurity.HasEditPermissions(Me.ModuleId) Then
+            Throw New HttpException(403, "uid must be the signed-in user, with edit rights on mid")
+        End If
 
         Dim _TwitterController As TwitterController = New TwitterController
 
@@ -101,7 +104,7 @@ Public Class SearchHistoryHandler
 
             SB.Append("[")
             For Each H As SearchHistoryInfo In History
-                SB.AppendFormat("""{0}""", H.SearchText)
+                SB.AppendFormat("""{0}""", HttpUtility.JavaScriptStringEncode(H.SearchText))
                 If Index <> History.Count - 1 Then
                     SB.Append(", ")
                 End If

@@ -102,6 +102,9 @@ Public Class SettingsHandler : Implements Web.IHttpHandler, System.Web.SessionSt
             Else
                 Throw New ArgumentNullException("mid parameter missing")
             End If
+            If Not DotNetNuke.Security.PortalSecurity.HasEditPermissions(ModuleId) Then
+                Throw New HttpException(403, "edit rights on mid missing")
+            End If
             If Not context.Request.QueryString("tck") Is Nothing Then
                 p_TwitterConsumerKey = context.Request.QueryString("tck").ToString
             End If

@@ -48,9 +48,9 @@ Public MustInherit Class ViewTwitterView
             If Not String.IsNullOrEmpty(p_OAuth_Token) Then
                 Return p_OAuth_Token
             End If
-            Dim p As Object = Me.Request.Cookies.Item("oauth_token")
+            Dim p As System.Web.HttpCookie = Me.Request.Cookies.Item("oauth_token")
             If (p IsNot Nothing) Then
-                p_OAuth_Token = p.ToString
+                p_OAuth_Token = p.Value
             End If
             Return p_OAuth_Token
         End Get
@@ -61,9 +61,9 @@ Public MustInherit Class ViewTwitterView
             If Not String.IsNullOrEmpty(p_OAuth_Secret) Then
                 Return p_OAuth_Secret
             End If
-            Dim p As Object = Me.Request.Cookies.Item("oauth_verifier")
+            Dim p As System.Web.HttpCookie = Me.Request.Cookies.Item("oauth_verifier")
             If (p IsNot Nothing) Then
-                p_OAuth_Secret = p.ToString
+                p_OAuth_Secret = p.Value
             End If
             Return p_OAuth_Secret
         End Get
@@ -115,9 +115,9 @@ Public MustInherit Class ViewTwitterView
                 Return p_SearchHandlerPath
             End If
             If Request.IsSecureConnection Then
-                p_SearchHandlerPath = "https://" & Request.Url.Host & ControlPath & "search.ashx"
+                p_SearchHandlerPath = "https://" & Request.Url.Authority & ControlPath & "search.ashx"
             Else
-                p_SearchHandlerPath = "http://" & Request.Url.Host & ControlPath & "search.ashx"
+                p_SearchHandlerPath = "http://" & Request.Url.Authority & ControlPath & "search.ashx"
             End If
             Return p_SearchHandlerPath
         End Get

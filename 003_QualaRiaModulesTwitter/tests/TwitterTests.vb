@@ -61,10 +61,13 @@ Public Class TwitterTests
     <Fact>
     Public Sub SearchHistorySavesEachTextOnce()
         Dim text As String = Guid.NewGuid().ToString("N")
-        For Each saved As String In {text & "-a", text & "-a", text & "-b"}
-            Assert.Equal("true", GetPage(Handlers & "SearchHistory.ashx?ac=save&mid=1&uid=7&st=" & saved))
+        For Each saved As String In {text & "-a", text & "-a", text & "-""b"" c:\d"}
+            Assert.Equal("true", GetPage(Handlers & "SearchHistory.ashx?ac=save&mid=1&uid=1&st=" & Uri.EscapeDataString(saved)))
         Next
-        Assert.Equal("[""" & text & "-a"", """ & text & "-b""]", GetPage(Handlers & "SearchHistory.ashx?ac=get&mid=1&uid=7&st=" & text))
+        Assert.Equal("[""" & text & "-a"", """ & text & "-\""b\"" c:\\d""]", GetPage(Handlers & "SearchHistory.ashx?ac=get&mid=1&uid=1&st=" & text))
+        ' Only the signed-in user (the stand-in's user 1) keeps a history through the handler.
+        Dim other As HttpResponseMessage = New HttpClient().GetAsync(Url & Handlers & "SearchHistory.ashx?ac=save&mid=1&uid=7&st=" & text).Result
+        Assert.Equal(Net.HttpStatusCode.Forbidden, other.StatusCode)
     End Sub
 
     <Fact>

@@ -131,5 +131,10 @@ Namespace Security
             If flag = FilterFlag.NoMarkup Then text = System.Text.RegularExpressions.Regex.Replace(text, "<[^>]*>", "")
             Return text
         End Function
+
+        ''' <summary>Whether the signed-in user may edit the module: the administrator edits every module.</summary>
+        Public Shared Function HasEditPermissions(ByVal ModuleId As Integer) As Boolean
+            Return Entities.Users.UserController.GetCurrentUserInfo().IsInRole(New Entities.Portals.PortalSettings().AdministratorRoleName)
+        End Function
     End Class
 End Namespace

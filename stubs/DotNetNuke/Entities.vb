@@ -14,6 +14,13 @@ Namespace Entities.Users
             Return role = New PortalSettings().AdministratorRoleName
         End Function
     End Class
+
+    Public Class UserController
+        ''' <summary>The signed-in user of the request: the stand-in's one user.</summary>
+        Public Shared Function GetCurrentUserInfo() As UserInfo
+            Return New UserInfo()
+        End Function
+    End Class
 End Namespace
 
 Namespace Entities.Portals
