@@ -140,6 +140,8 @@ Public Class EditRule
                     FeedHandlerController.AddFeedRule(Feed.FeedId, txtRuleName.Text, txtLookFor.Text, txtReplaceWith.Text)
                 End If
                 GoBack()
+            Catch exc As System.Threading.ThreadAbortException
+                ' GoBack's redirect ends the response by aborting the thread: the save went through.
             Catch exc As Exception
                 ' The message and stack trace are shown in the module and also logged, and the
                 ' editor stays on the form with the entered values.
@@ -157,7 +159,7 @@ Public Class EditRule
             ClientAPI.RegisterStartUpScript(Page, "WnsXfhEditRule_Alert", GetClientScriptBlock(String.Format("alert('{0}');", message)))
         Else
             Dim url As String = GetFeedRuleTestUrl()
-            ClientAPI.RegisterStartUpScript(Page, "WnsXfhEditRule_Window", GetClientScriptBlock(String.Format("window.open('{0}','WnsXfhFeedComparer','status=0,toolbar=0,menubar=0,resizable=0,scrollbars=1,height=600,width=800');", url)))
+            ClientAPI.RegisterStartUpScript(Page, "WnsXfhEditRule_Window", GetClientScriptBlock(String.Format("window.open('{0}','WnsXfhFeedComparer','status=0,toolbar=0,menubar=0,resizable=0,scrollbars=1,height=600,width=800');", System.Web.HttpUtility.JavaScriptStringEncode(url))))
         End If
     End Sub
 

@@ -124,15 +124,15 @@ Public NotInheritable Class FeedInfoCollection
                 ' fill business object
                 Dim fi As New FeedInfo()
                 ' A NULL column comes back as DBNull.Value, not Nothing. Its ToString is
-                ' empty, so Integer.Parse throws on a NULL integer column, while string
-                ' columns get an empty string.
+                ' empty, so string columns get an empty string, and a NULL feed_module_id
+                ' is skipped and keeps Null.NullInteger.
                 If dr.Item("feed_id") IsNot Nothing Then _
                     fi.FeedId = Integer.Parse(dr.Item("feed_id").ToString(), Globalization.NumberStyles.Integer)
                 If dr.Item("feed_name") IsNot Nothing Then _
                     fi.FeedName = dr.Item("feed_name").ToString()
                 If dr.Item("module_id") IsNot Nothing Then _
                     fi.ModuleId = Integer.Parse(dr.Item("module_id").ToString(), Globalization.NumberStyles.Integer)
-                If dr.Item("feed_module_id") IsNot Nothing Then _
+                If Not IsDBNull(dr.Item("feed_module_id")) Then _
                     fi.FeedModuleId = Integer.Parse(dr.Item("feed_module_id").ToString(), Globalization.NumberStyles.Integer)
                 If dr.Item("feed_import_url") IsNot Nothing Then _
                     fi.FeedImportUrl = dr.Item("feed_import_url").ToString()

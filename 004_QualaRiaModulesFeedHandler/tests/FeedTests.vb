@@ -53,4 +53,18 @@ Public Class FeedTests
         Assert.Equal("<c>ccy</c>", FeedHandlerController.ApplyFeedRules("<a>abxy</a>", rules))
     End Sub
 
+    <Fact>
+    Public Sub FillKeepsAFeedWithoutFeedModuleIdAndTheFeedsAfterIt()
+        Dim table As New Data.DataTable()
+        For Each column As String In {"feed_id", "feed_name", "module_id", "feed_module_id", "feed_import_url", "feed_url"}
+            table.Columns.Add(column)
+        Next
+        table.Rows.Add(1, "Imported", 2, DBNull.Value, "http://localhost/feed.xml", "Feed.ashx")
+        table.Rows.Add(2, "Module", 2, 1, "", "Feed.ashx")
+        Dim feeds As New FeedInfoCollection
+        feeds.Fill(table.CreateDataReader())
+        Assert.Equal(2, feeds.Count)
+        Assert.Equal({-1, 1}, {feeds(0).FeedModuleId, feeds(1).FeedModuleId})
+    End Sub
+
 End Class
