@@ -90,7 +90,7 @@ Namespace Entities.Modules
         Public Property TabModuleId As Integer
         Public Property PortalId As Integer
 
-        Public ReadOnly Property UserInfo As UserInfo = New UserInfo()
+        Public ReadOnly Property UserInfo As UserInfo = UserController.GetCurrentUserInfo()
         Public ReadOnly Property PortalSettings As PortalSettings = New PortalSettings()
 
         Public ReadOnly Property UserId As Integer
