@@ -2,8 +2,7 @@ Imports DotNetNuke
 Imports DotNetNuke.Common.Utilities
 
 ''' <summary>
-''' Serializable tweet author with a display name and a URI. The second constructor stores its
-''' Author argument as Uri.
+''' Serializable tweet author with a display name and a URI.
 ''' </summary>
 <Serializable()> _
 Public NotInheritable Class AuthorInfo
@@ -26,10 +25,10 @@ Public NotInheritable Class AuthorInfo
 
     End Sub
 
-    Public Sub New(ByVal Name As String, ByVal Author As String)
+    Public Sub New(ByVal Name As String, ByVal Uri As String)
 
         p_Name = Name
-        p_Uri = Author
+        p_Uri = Uri
 
     End Sub
 

@@ -178,7 +178,7 @@ Public MustInherit Class EditTwitterView
 
     Private Sub SaveSettings()
 
-        Dim _HostController As New TwitterController
+        Dim _TwitterController As New TwitterController
         Dim _PortalSecurity As New PortalSecurity
         ' The text is trimmed and markup-filtered here. Only the history entry uses this
         ' filtered value.
@@ -186,7 +186,7 @@ Public MustInherit Class EditTwitterView
 
         ' A history row is added only when this user has no row with the same filtered text,
         ' so repeated saves do not duplicate it.
-        If Not _HostController.DoesSearchHistoryExist(Me.UserId, _Search) Then _HostController.AddSearchHistory(Me.ModuleId, Me.UserId, _Search)
+        If Not _TwitterController.DoesSearchHistoryExist(Me.UserId, _Search) Then _TwitterController.AddSearchHistory(Me.ModuleId, Me.UserId, _Search)
 
         Dim _Settings As New ModuleController
 

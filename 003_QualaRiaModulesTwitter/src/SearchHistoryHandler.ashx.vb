@@ -11,7 +11,7 @@ Public Class SearchHistoryHandler
 
     Private p_SearchTerms As String = Null.NullString
     Private p_Action As String = Null.NullString
-    Private p_Moduleid As Int32 = Null.NullInteger
+    Private p_ModuleId As Int32 = Null.NullInteger
     Private p_UserId As Int32 = Null.NullInteger
 
 #End Region
@@ -32,7 +32,7 @@ Public Class SearchHistoryHandler
 
     Private ReadOnly Property ModuleId As Int32
         Get
-            Return p_Moduleid
+            Return p_ModuleId
         End Get
     End Property
 
@@ -59,7 +59,7 @@ Public Class SearchHistoryHandler
             Throw New ArgumentNullException("ac")
         End If
         If context.Request.QueryString("mid") IsNot Nothing Then
-            p_Moduleid = Int32.Parse(context.Request.QueryString("mid").ToString, System.Globalization.NumberStyles.Integer)
+            p_ModuleId = Int32.Parse(context.Request.QueryString("mid").ToString, System.Globalization.NumberStyles.Integer)
         Else
             Throw New ArgumentNullException("mid")
         End If

@@ -48,9 +48,9 @@ Public MustInherit Class ViewTwitterView
             If Not String.IsNullOrEmpty(p_OAuth_Token) Then
                 Return p_OAuth_Token
             End If
-            Dim p As System.Web.HttpCookie = Me.Request.Cookies.Item("oauth_token")
-            If (p IsNot Nothing) Then
-                p_OAuth_Token = p.Value
+            Dim cookie As System.Web.HttpCookie = Me.Request.Cookies.Item("oauth_token")
+            If (cookie IsNot Nothing) Then
+                p_OAuth_Token = cookie.Value
             End If
             Return p_OAuth_Token
         End Get
@@ -61,9 +61,9 @@ Public MustInherit Class ViewTwitterView
             If Not String.IsNullOrEmpty(p_OAuth_Secret) Then
                 Return p_OAuth_Secret
             End If
-            Dim p As System.Web.HttpCookie = Me.Request.Cookies.Item("oauth_verifier")
-            If (p IsNot Nothing) Then
-                p_OAuth_Secret = p.Value
+            Dim cookie As System.Web.HttpCookie = Me.Request.Cookies.Item("oauth_verifier")
+            If (cookie IsNot Nothing) Then
+                p_OAuth_Secret = cookie.Value
             End If
             Return p_OAuth_Secret
         End Get
