@@ -36,7 +36,6 @@ namespace QualaRia.Modules.FeedHandler
         private const string c_GetModuleIds = "GetModuleIds";
 
         public SqlDataProvider()
-            : base()
         {
             p_providerConfiguration = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration(ProviderType);
             p_connectionString = string.Empty;

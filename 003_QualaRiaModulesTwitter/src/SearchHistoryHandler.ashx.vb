@@ -95,8 +95,7 @@ Public Class SearchHistoryHandler
         Dim RetValue As String
 
         Dim _TwitterController As TwitterController = New TwitterController
-        Dim History As SearchHistoryInfoCollection = New SearchHistoryInfoCollection
-        History = _TwitterController.GetSearchHistoryByModuleIdLike(Me.ModuleId, Me.SearchTerms)
+        Dim History As SearchHistoryInfoCollection = _TwitterController.GetSearchHistoryByModuleIdLike(Me.ModuleId, Me.SearchTerms)
 
         If History IsNot Nothing AndAlso History.Count > 0 Then
             Dim Index As Int32 = 0
@@ -113,8 +112,6 @@ Public Class SearchHistoryHandler
             SB.Append("]")
 
             RetValue = SB.ToString
-
-            History = Nothing
 
         Else
             RetValue = Null.NullString

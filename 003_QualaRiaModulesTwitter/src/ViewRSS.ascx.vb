@@ -154,8 +154,7 @@ Public MustInherit Class ViewTwitterView
 
     Private Sub BindData()
         LocalizeModule()
-        If Not String.IsNullOrEmpty(Me.OAuth_Token) And Not String.IsNullOrEmpty(Me.OAuth_Secret) Then
-        Else
+        If String.IsNullOrEmpty(Me.OAuth_Token) Or String.IsNullOrEmpty(Me.OAuth_Secret) Then
             p_ShowAuthenticate = True
         End If
         If String.IsNullOrEmpty(Me.TwitterSearchTerms) Then

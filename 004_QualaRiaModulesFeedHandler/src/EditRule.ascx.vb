@@ -74,7 +74,6 @@ Public Class EditRule
             ' Once GetFeed has returned a feed, it is kept for the rest of the request, so
             ' later reads of Feed don't query again.
             If p_Feed Is Nothing Then
-                p_Feed = New FeedInfo
                 p_Feed = FeedHandlerController.GetFeed(FeedId)
             End If
             Return p_Feed
@@ -84,7 +83,6 @@ Public Class EditRule
     Private Property Rule() As FeedRuleInfo
         Get
             If p_Rule Is Nothing Then
-                p_Rule = New FeedRuleInfo
                 p_Rule = FeedHandlerController.GetFeedRule(RuleId)
             End If
             Return p_Rule
@@ -208,8 +206,6 @@ Public Class EditRule
     Private Function GetFeedRuleTestUrl() As String
         Try
             ' /DesktopModules/WnsModules/FeedHandler/FeedRuleTest.aspx?FeedUrl="..."&LookFor="..."&ReplaceWith="..."
-            Dim strResult As String
-
             ' ResolveClientUrl turns the module-relative path into a URL the browser can use
             ' from the current page.
             Dim strFeedRuleTestUrl As String = Page.ResolveClientUrl(ModulePath & "FeedRuleTest.aspx")
@@ -230,9 +226,7 @@ Public Class EditRule
 
             End If
 
-            strResult = strFeedRuleTestUrl & strQueryString
-
-            Return strResult
+            Return strFeedRuleTestUrl & strQueryString
 
         Catch ex As Exception
             LogException(ex)

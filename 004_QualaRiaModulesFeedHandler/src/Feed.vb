@@ -93,7 +93,6 @@ Public Class Feed : Implements IHttpHandler, IRequiresSessionState
     Private ReadOnly Property Feed() As FeedInfo
         Get
             If p_Feed Is Nothing Then
-                p_Feed = New FeedInfo()
                 p_Feed = FeedHandlerController.GetFeed(FeedId)
             End If
             Return p_Feed
@@ -103,7 +102,6 @@ Public Class Feed : Implements IHttpHandler, IRequiresSessionState
     Private ReadOnly Property FeedRules() As FeedRuleInfoCollection
         Get
             If p_FeedRules Is Nothing Then
-                p_FeedRules = New FeedRuleInfoCollection
                 p_FeedRules = FeedHandlerController.GetFeedRules(FeedId)
             End If
             Return p_FeedRules
