@@ -18,21 +18,21 @@ if ! mysqladmin ping >/dev/null 2>&1; then
   service mariadb start >/dev/null || service mysql start >/dev/null
 fi
 mysql < stubs/host/host.sql
-for f in 00*/src/*.sql; do [ -e "$f" ] && mysql qualaria < "$f"; done
+for f in *.SqlDataProvider/*.sql; do [ -e "$f" ] && mysql qualaria < "$f"; done
 
 dotnet build QualaRia.slnx -c Release -v q -nologo
 
 # The site: bin/ with the DLLs, the host files at the root, each module's markup in its folder.
 rm -rf "$SITE" && mkdir -p "$SITE/bin" "$RUN/tmp"
-find . -path ./site -prune -o -path '*/bin/Release/net48/*' -name '*.dll' -not -path '*/tests/*' -print | xargs -I{} cp {} "$SITE/bin"
-cp stubs/host/*.aspx stubs/host/web.config 005_part/src/Test.aspx "$SITE/"
+find . -path ./site -prune -o -path '*/bin/Release/net48/*' -name '*.dll' -not -path './*.Tests/*' -print | xargs -I{} cp {} "$SITE/bin"
+cp stubs/host/*.aspx stubs/host/web.config TestPage/Test.aspx "$SITE/"
 sed -i "s/:8080\//:$PORT\//" "$SITE/web.config"
 layout() { # layout SRC MODULE: the markup and resources of a module
   mkdir -p "$SITE/DesktopModules/WnsModules/$2"
   (cd "$1" && find . -name '*.as?x' -o -name '*.resx' | xargs cp --parents -t "$SITE/DesktopModules/WnsModules/$2")
 }
-layout 004_QualaRiaModulesFeedHandler/src FeedHandler
-layout 003_QualaRiaModulesTwitter/src Twitter
+layout QualaRia.Modules.FeedHandler FeedHandler
+layout QualaRia.Modules.Twitter Twitter
 mkdir -p "$SITE/App_Data" && cp stubs/TwitterSearch/tweets.xml "$SITE/App_Data/"
 cp stubs/TwitterSearch/TwitterSearch.ashx "$SITE/"
 
