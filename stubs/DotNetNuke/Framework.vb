@@ -29,14 +29,10 @@ End Namespace
 
 Namespace Framework.Providers
     Public Class Provider
-        Public ReadOnly Property Name As String
-        Public ReadOnly Property Type As String
         ''' <summary>Every attribute of the provider's element.</summary>
         Public ReadOnly Property Attributes As New NameValueCollection()
 
         Friend Sub New(ByVal element As XmlElement)
-            Name = element.GetAttribute("name")
-            Type = element.GetAttribute("type")
             For Each attribute As XmlAttribute In element.Attributes
                 Attributes.Add(attribute.Name, attribute.Value)
             Next
